@@ -1,0 +1,10 @@
+Partial Class KeypadTextbox
+
+  Inherits System.Windows.Forms.Control
+
+  Private Sub InitializeComponent()
+    Me.SuspendLayout()
+    Me.ResumeLayout(False)
+  End Sub
+
+End Class
