@@ -73,7 +73,7 @@ Public Class BarcodeCODE128
         For intLoop2 = 0 To bdata.Height - 1
             ' Rows are written at Stride offsets because Stride can be larger than Width * 3 when
             ' rows are padded to four bytes.
-            Marshal.Copy(ab24bitData, 0, New IntPtr(bdata.Scan0.ToInt32 + (bdata.Stride * intLoop2)), ab24bitData.Length)
+            Marshal.Copy(ab24bitData, 0, New IntPtr(bdata.Scan0.ToInt64 + (bdata.Stride * intLoop2)), ab24bitData.Length)
         Next
 
         'Unlock the bitmap
@@ -125,10 +125,10 @@ Public Class BarcodeCODE128
             For intLoop2 = 0 To intHeightMultiplier - 1
                 If bytCurrentColor Then
                     'Black
-                    Marshal.Copy(ab24bitDataHigh, 0, New IntPtr(bdata.Scan0.ToInt32 + (bdata.Stride * intLoop3)), ab24bitDataHigh.Length)
+                    Marshal.Copy(ab24bitDataHigh, 0, New IntPtr(bdata.Scan0.ToInt64 + (bdata.Stride * intLoop3)), ab24bitDataHigh.Length)
                 Else
                     'White
-                    Marshal.Copy(ab24bitDataLow, 0, New IntPtr(bdata.Scan0.ToInt32 + (bdata.Stride * intLoop3)), ab24bitDataLow.Length)
+                    Marshal.Copy(ab24bitDataLow, 0, New IntPtr(bdata.Scan0.ToInt64 + (bdata.Stride * intLoop3)), ab24bitDataLow.Length)
                 End If
                 ' intLoop3 starts at 0 and advances once per row written. Its total equals modules
                 ' * multiplier, which is exactly the bitmap height.

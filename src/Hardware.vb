@@ -13,11 +13,11 @@ Public Class Hardware
   ''' </summary>
   Public Shared Sub Initialize()
     Try
-      m_spSuccess = New SoundPlayer(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase), "Success.wav"))
+      m_spSuccess = New SoundPlayer(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "Success.wav"))
     Catch
     End Try
     Try
-      m_spFailure = New SoundPlayer(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase), "Failure.wav"))
+      m_spFailure = New SoundPlayer(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "Failure.wav"))
     Catch
     End Try
   End Sub

@@ -12,6 +12,18 @@ Public Class KeyboardKey
     Private m_intHighlight As Integer
 
     ''' <summary>
+    ''' A key never changes once built, so every value is given here.
+    ''' </summary>
+    Public Sub New(ByVal rBounds As Rectangle, ByVal strDisplay As String, ByVal strValue As String, ByVal strCommand As String, ByVal intNewState As Integer, ByVal intHighlight As Integer)
+        m_rBounds = rBounds
+        m_strDisplay = strDisplay
+        m_strValue = strValue
+        m_strCommand = strCommand
+        m_intNewState = intNewState
+        m_intHighlight = intHighlight
+    End Sub
+
+    ''' <summary>
     ''' Rectangle is a structure, so callers get a copy. Changing it does not move the key.
     ''' </summary>
     Public ReadOnly Property Bounds() As Rectangle

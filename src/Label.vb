@@ -338,6 +338,9 @@ Public Class Label
     ''' constrant and only measuring one line even if the string is wrapped. 
     ''' </summary>
     Public Shared Function Measure(gGraphics As Graphics, strString As String, fFont As Font, sngWidth As Single) As SizeF
+      ' Only the Compact Framework lacks a wrapping MeasureString, and only Windows CE has coredll.
+      If Environment.OSVersion.Platform <> PlatformID.WinCE Then Return gGraphics.MeasureString(strString, fFont, CInt(sngWidth))
+
       ' constant params
       Const UnlimitedHeight As Int32 = Int32.MaxValue
 
