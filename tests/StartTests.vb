@@ -1,0 +1,59 @@
+Imports System.Data.SQLite
+
+''' <summary>
+''' The start: the database that Sub Main opens and ucPreload loads, and the settings it reads.
+''' </summary>
+<Collection(ProgramCollection.NAME)>
+Public Class StartTests
+
+#Region "Database"
+
+    <Fact>
+    Public Sub FirstStartCreatesBothTablesAndLoadsWhatIsStored()
+        NewDatabase()
+
+        DbProduct.ImportRecords(New List(Of DbProduct) From {NewProduct("4021", "Full Cream Milk 2L", 3.5D)})
+        DbBarcode.ImportRecords(New List(Of DbBarcode) From {NewBarcode("9300000000011", "4021")})
+
+        ' What ucPreload's timer does on every start.
+        DbBarcode.LoadRecords()
+        DbProduct.LoadRecords()
+
+        Assert.Equal("4021", DbBarcode.TableData.Single().ProductCode)
+        Assert.Equal("Full Cream Milk 2L", DbProduct.TableData.Single().Description)
+        Assert.Equal(3.5D, DbProduct.TableData.Single().StandardPrice)
+    End Sub
+
+    <Fact>
+    Public Sub OlderProductTableGetsTheNewColumns()
+        If Database.Connection IsNot Nothing Then Database.Connection.Close()
+        If File.Exists(DatabaseFile) Then File.Delete(DatabaseFile)
+        SQLiteConnection.CreateFile(DatabaseFile)
+        Using scConnection As New SQLiteConnection("Data Source=" & DatabaseFile)
+            scConnection.Open()
+            Using scCommand As New SQLiteCommand("CREATE TABLE [Products] ([ProductCode] VARCHAR(6) PRIMARY KEY, [Description] NVARCHAR(30) NOT NULL, [Price] DECIMAL(6,2) NOT NULL, [Condition] VARCHAR(1) NOT NULL, [PriceFlag] VARCHAR(1) NOT NULL)", scConnection)
+                scCommand.ExecuteNonQuery()
+            End Using
+        End Using
+
+        Database.Initialize()
+
+        Assert.Subset(New HashSet(Of String)(Database.GetFieldList("Products")), New HashSet(Of String) From {"currentprice", "promoenddate", "infoflags"})
+    End Sub
+
+#End Region
+
+#Region "Settings"
+
+    <Fact>
+    Public Sub DamagedSettingsFileFallsBackToTheBackup()
+        Dim csSaved As New clsSettings With {.LabelWidthDots = 412}
+        csSaved.SaveSettings()
+        File.WriteAllText(SettingsFile, "<Settings><LabelWidthDots>")
+
+        Assert.Equal(412, clsSettings.LoadSettings().LabelWidthDots)
+    End Sub
+
+#End Region
+
+End Class
