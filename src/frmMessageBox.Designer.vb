@@ -47,7 +47,6 @@ Partial Class frmMessageBox
         Me.AcceptButton = Me.butOK
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
-        Me.BackColor = System.Drawing.Color.White
         Me.ClientSize = New System.Drawing.Size(220, 144)
         Me.ControlBox = False
         Me.Controls.Add(Me.butOK)

@@ -1,4 +1,5 @@
 Imports System.Data.SQLite
+Imports System.Reflection
 
 ''' <summary>
 ''' The start: the database that Sub Main opens and ucPreload loads, and the settings it reads.
@@ -39,6 +40,23 @@ Public Class StartTests
         Database.Initialize()
 
         Assert.Subset(New HashSet(Of String)(Database.GetFieldList("Products")), New HashSet(Of String) From {"currentprice", "promoenddate", "infoflags"})
+    End Sub
+
+#End Region
+
+#Region "Sounds"
+
+    ''' <summary>
+    ''' The sounds load from the program's folder; a path that the player cannot read would end the
+    ''' program on the player's own thread at the first sound.
+    ''' </summary>
+    <Fact>
+    Public Sub SoundsLoadFromTheProgramFolder()
+        Hardware.Initialize()
+
+        For Each strField As String In {"m_spSuccess", "m_spFailure"}
+            DirectCast(GetType(Hardware).GetField(strField, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Media.SoundPlayer).Load()
+        Next
     End Sub
 
 #End Region
