@@ -96,6 +96,8 @@ Public Class BarcodeCODE128
 
         'Get the max number of lines the barcode can be stretched to
         Dim intHeightMultiplier As Integer = Int(intAvailableHeight / abytRawBarcodeData.Length)
+        ' One line a module is the least a barcode can have, even where it is taller than the room.
+        If intHeightMultiplier < 1 Then intHeightMultiplier = 1
         intBarcodeHeight = abytRawBarcodeData.Length * intHeightMultiplier
 
         'Reverse the barcode data

@@ -14,6 +14,11 @@ Public Class DbBarcode
 
   Private m_strBarcode As String = String.Empty
   Private m_strProductCode As String = String.Empty
+  ''' <summary>
+  ''' The key of the stored row while an edit of Barcode is not saved yet, else Nothing: Apply
+  ''' finds that row by it.
+  ''' </summary>
+  Private m_strStoredBarcode As String
 
   Public Shared ReadOnly Property TableData As RecordBindingList(Of DbBarcode)
     Get
@@ -31,6 +36,7 @@ Public Class DbBarcode
     Set(value As String)
       ' Assigning the same value leaves the record clean and raises no event.
       If Not m_strBarcode = value Then
+        If Not NewRecord AndAlso m_strStoredBarcode Is Nothing Then m_strStoredBarcode = m_strBarcode
         m_strBarcode = value
         MarkDirty()
         OnChange("Barcode")
@@ -86,6 +92,8 @@ Public Class DbBarcode
   ''' them again.
   ''' </summary>
   Public Shared Sub ImportRecords(lstRecords As List(Of DbBarcode))
+    ' Loading first keeps a later first access from loading the new rows and then adding them again.
+    If ms_rblTableData Is Nothing Then LoadRecords()
     Using scTransaction =  Database.Connection.BeginTransaction
       Using scCommand = New SQLiteCommand("INSERT INTO [Barcodes] ([Barcode], [ProductCode]) VALUES (@Barcode, @ProductCode)", Database.Connection, scTransaction)
         scCommand.Parameters.Add("@Barcode", DbType.String, 30)
@@ -116,11 +124,10 @@ Public Class DbBarcode
           Using scCommand = New SQLiteCommand("DELETE FROM [Barcodes] WHERE [Barcode] = @Barcode", Database.Connection, scTransaction)
             scCommand.Parameters.Add("@Barcode", DbType.String, 30)
             For Each recData In ms_rblTableData.RemovedItems
-              scCommand.Parameters("@Barcode").Value = recData.Barcode
+              scCommand.Parameters("@Barcode").Value = If(recData.m_strStoredBarcode, recData.Barcode)
               scCommand.ExecuteNonQuery()
             Next
           End Using
-          ms_rblTableData.RemovedItems.Clear()
         End If
         Using scCommandInsert = New SQLiteCommand("INSERT INTO [Barcodes] ([Barcode], [ProductCode]) VALUES (@Barcode, @ProductCode)", Database.Connection, scTransaction)
           scCommandInsert.Parameters.Add("@Barcode", DbType.String, 30)
@@ -134,17 +141,28 @@ Public Class DbBarcode
                 scCommandInsert.Parameters("@Barcode").Value = recData.Barcode
                 scCommandInsert.Parameters("@ProductCode").Value = recData.ProductCode
                 scCommandInsert.ExecuteNonQuery()
-                recData.AcceptChanges()
               ElseIf recData.DirtyRecord Then
+                If recData.m_strStoredBarcode IsNot Nothing Then
+                  Using scCommandRename = New SQLiteCommand("UPDATE [Barcodes] SET [Barcode] = @Barcode WHERE [Barcode] = @StoredBarcode", Database.Connection, scTransaction)
+                    scCommandRename.Parameters.AddWithValue("@Barcode", recData.Barcode)
+                    scCommandRename.Parameters.AddWithValue("@StoredBarcode", recData.m_strStoredBarcode)
+                    scCommandRename.ExecuteNonQuery()
+                  End Using
+                End If
                 scCommandUpdate.Parameters("@Barcode").Value = recData.Barcode
                 scCommandUpdate.Parameters("@ProductCode").Value = recData.ProductCode
                 scCommandUpdate.ExecuteNonQuery()
-                recData.AcceptChanges()
               End If
             Next
           End Using
         End Using
         scTransaction.Commit()
+        ' Only a committed save clears what it wrote; after a rollback the next Apply sends it all again.
+        ms_rblTableData.RemovedItems.Clear()
+        For Each recData In ms_rblTableData
+          recData.m_strStoredBarcode = Nothing
+          recData.AcceptChanges()
+        Next
       End Using
     End If
 

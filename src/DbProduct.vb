@@ -31,6 +31,7 @@ Public Class DbProduct
             ' Only a real change marks the record dirty and raises OnChange, so assigning the same
             ' value again does not cause an update in Apply.
             If m_strProductCode <> value Then    ' if values changed
+                If Not NewRecord AndAlso m_strStoredProductCode Is Nothing Then m_strStoredProductCode = m_strProductCode
                 m_strProductCode = value
 
                 MarkDirty() ' mark this record changed
@@ -39,6 +40,11 @@ Public Class DbProduct
         End Set
     End Property
     Private m_strProductCode As String = String.Empty
+    ''' <summary>
+    ''' The key of the stored row while an edit of ProductCode is not saved yet, else Nothing: Apply
+    ''' finds that row by it.
+    ''' </summary>
+    Private m_strStoredProductCode As String
 
     Public Property Description As String
         Get
@@ -177,13 +183,13 @@ Public Class DbProduct
 
         For Each product In TableData
             If product.Description.ToLower.Contains(strSearchTerm) Then
-                rblResults.Add(product)
-
-                ' The limit is checked after adding, so the loop stops as soon as the count
-                ' reaches intLimit.
+                ' The limit is checked before adding, so the loop stops once the count has reached
+                ' intLimit, and a limit of zero returns none.
                 If intLimit >= 0 AndAlso rblResults.Count >= intLimit Then
                     Exit For
                 End If
+
+                rblResults.Add(product)
             End If
         Next
 
@@ -227,6 +233,9 @@ Public Class DbProduct
     Public Shared Sub ImportRecords(lstRecords As List(Of DbProduct))
         ' All inserts share one transaction, so a failing row, such as a duplicate ProductCode on
         ' the primary key, leaves none of them committed.
+        ' Loading first keeps a later first access from loading the new rows and then adding them
+        ' again.
+        If ms_rblTableData Is Nothing Then LoadRecords()
         Using sqlTransaction As SQLiteTransaction = Database.Connection.BeginTransaction
             Using sqlCommand As New SQLiteCommand("INSERT INTO [Products] ([ProductCode], [Description], [Price], [Condition], [PriceFlag], [CurrentPrice], [PromoEndDate], [InfoFlags]) VALUES (@ProductCode, @Description, @Price, @Condition, @PriceFlag, @CurrentPrice, @PromoEndDate, @InfoFlags)", Database.Connection, sqlTransaction)
                 sqlCommand.Parameters.Add("@ProductCode", DbType.String, 6)
@@ -293,12 +302,10 @@ Public Class DbProduct
                     sqlCommand.Parameters.Add("@ProductCode", DbType.String, 50)
 
                     For Each delProduct In ms_rblTableData.RemovedItems
-                        sqlCommand.Parameters("@ProductCode").Value = delProduct.ProductCode
+                        sqlCommand.Parameters("@ProductCode").Value = If(delProduct.m_strStoredProductCode, delProduct.ProductCode)
                         sqlCommand.ExecuteNonQuery()
                     Next
                 End Using
-
-                ms_rblTableData.RemovedItems.Clear()
             End If
 
             ' create an empty command
@@ -347,11 +354,15 @@ Public Class DbProduct
                             sqlInsertCommand.Parameters("@InfoFlags").Value = If(product.InfoFlags Is Nothing, String.Empty, product.InfoFlags)
 
                             sqlInsertCommand.ExecuteNonQuery()
-                            ' Clearing the flags here keeps the next Apply from sending the same
-                            ' row again.
-                            product.AcceptChanges() ' accept changes since we've successfully sent them off to the database
 
                         ElseIf product.DirtyRecord Then    ' if this is an existing record that has been modified, do an update
+                            If product.m_strStoredProductCode IsNot Nothing Then
+                                Using sqlRenameCommand As New SQLiteCommand("UPDATE [Products] SET [ProductCode] = @ProductCode WHERE [ProductCode] = @StoredProductCode", Database.Connection, sqlTransaction)
+                                    sqlRenameCommand.Parameters.AddWithValue("@ProductCode", product.ProductCode)
+                                    sqlRenameCommand.Parameters.AddWithValue("@StoredProductCode", product.m_strStoredProductCode)
+                                    sqlRenameCommand.ExecuteNonQuery()
+                                End Using
+                            End If
                             sqlUpdateCommand.Parameters("@ProductCode").Value = product.ProductCode
                             sqlUpdateCommand.Parameters("@Description").Value = product.Description
                             sqlUpdateCommand.Parameters("@Price").Value = product.StandardPrice
@@ -370,7 +381,6 @@ Public Class DbProduct
                             sqlUpdateCommand.Parameters("@InfoFlags").Value = If(product.InfoFlags Is Nothing, String.Empty, product.InfoFlags)
 
                             sqlUpdateCommand.ExecuteNonQuery()
-                            product.AcceptChanges() ' accept changes since we've successfully sent them off to the database
                         End If
                     Next
                 End Using
@@ -378,6 +388,14 @@ Public Class DbProduct
 
             ' confirm our changes
             sqlTransaction.Commit()
+
+            ' Clearing the flags and removals only once they are committed keeps the next Apply
+            ' from sending the same rows again, and a rolled-back Apply sends them all again.
+            ms_rblTableData.RemovedItems.Clear()
+            For Each product In ms_rblTableData
+                product.m_strStoredProductCode = Nothing
+                product.AcceptChanges() ' accept changes since we've successfully sent them off to the database
+            Next
         End Using
     End Sub
 

@@ -14,11 +14,15 @@ Public Class Hardware
   Public Shared Sub Initialize()
     Try
       m_spSuccess = New SoundPlayer(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "Success.wav"))
+      m_spSuccess.Load()
     Catch
+      m_spSuccess = Nothing
     End Try
     Try
       m_spFailure = New SoundPlayer(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "Failure.wav"))
+      m_spFailure.Load()
     Catch
+      m_spFailure = Nothing
     End Try
   End Sub
 

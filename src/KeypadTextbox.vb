@@ -108,7 +108,7 @@ Public Class KeypadTextbox
           Using penCursor As New Pen(Color.Black)
 
             ' Clipped inside the one-pixel border so long text cannot paint over it.
-            e.Graphics.Clip = New Region(New Rectangle(1, 1, ClientRectangle.Width - 2, ClientRectangle.Height - 2))
+            e.Graphics.SetClip(New Rectangle(1, 1, ClientRectangle.Width - 2, ClientRectangle.Height - 2))
 
             sngLeft = 1
 
@@ -201,6 +201,9 @@ Public Class KeypadTextbox
       strAfter = Text.Substring(m_intSelectionStart + m_intSelectionLength)
     End If
 
+    ' The character replaces the selection, so a full box still takes one in place of a selection.
+    If strBefore.Length + 1 + strAfter.Length > m_intMaxLength Then Exit Sub
+
     m_intSelectionStart = strBefore.Length
     m_intSelectionLength = 1
     Text = strBefore & cCharacter & strAfter
@@ -237,6 +240,8 @@ Public Class KeypadTextbox
       strBefore = Text.Substring(0, m_intSelectionStart)
       strAfter = Text.Substring(m_intSelectionStart + m_intSelectionLength)
     End If
+
+    If strBefore.Length + 1 + strAfter.Length > m_intMaxLength Then Exit Sub
 
     m_intSelectionStart = strBefore.Length + 1
     m_intSelectionLength = 0

@@ -64,8 +64,11 @@ Public Class LabelPrinter
         ' A second Open does nothing, so the setup lines are sent only once per connection. Close
         ' followed by Open sends them again.
         If m_bpcConnection Is Nothing Then
-            m_bpcConnection = New BluetoothPrinterConnection(Settings.LabelPrinterMac)
-            m_bpcConnection.Open()
+            ' The field is set only once the connection is open, so an Open that failed is tried
+            ' again in full.
+            Dim bpcConnection As New BluetoothPrinterConnection(Settings.LabelPrinterMac)
+            bpcConnection.Open()
+            m_bpcConnection = bpcConnection
 
             ' Matches the UTF-8 encoding that Write uses for every line.
             Me.Write("ENCODING UTF-8")
@@ -136,12 +139,12 @@ Public Class LabelPrinter
     Public Sub DrawBarcode(ByVal strBarcode As String, ByVal strType As String, ByVal rRect As Rectangle, ByVal intRatio As Integer)
         ' The barcode text setting stays in effect, so each barcode method sets it again.
         Me.Command("BARCODE-TEXT", "OFF")
-        Me.Command("BARCODE", strType, CStr(rRect.Width), CStr(rRect.Height), CStr(rRect.Left), CStr(rRect.Top), strBarcode)
+        Me.Command("BARCODE", strType, CStr(rRect.Width), CStr(intRatio), CStr(rRect.Height), CStr(rRect.Left), CStr(rRect.Top), strBarcode)
     End Sub
 
     Public Sub DrawBarcodeWithText(ByVal strBarcode As String, ByVal strType As String, ByVal rRect As Rectangle, ByVal intRatio As Integer)
         Me.Command("BARCODE-TEXT", CStr(7), CStr(0), CStr(5))
-        Me.Command("BARCODE", strType, CStr(rRect.Width), CStr(rRect.Height), CStr(rRect.Left), CStr(rRect.Top), strBarcode)
+        Me.Command("BARCODE", strType, CStr(rRect.Width), CStr(intRatio), CStr(rRect.Height), CStr(rRect.Left), CStr(rRect.Top), strBarcode)
     End Sub
 
 

@@ -1,5 +1,6 @@
 ''' <summary>
-''' The keypad's entry rules: multi-tap on a text box, and MaxLength on both kinds of box.
+''' The keypad's entry rules: multi-tap on a text box, and MaxLength on both kinds of box and
+''' from the keyboard.
 ''' </summary>
 <Collection(ProgramCollection.NAME)>
 Public Class KeypadTests
@@ -65,6 +66,14 @@ Public Class KeypadTests
         m_ktbInput.Text = "1"
         m_ktbInput.SelectionStart = 1
         TypeText(m_kKeypad, "234")
+        Assert.Equal("12", m_ktbInput.Text)
+
+        ' The search keyboard types straight into the box, which keeps to MaxLength itself.
+        Using kKeyboard As New Keyboard With {.Size = New Size(234, 94)}
+            m_frmHost.Controls.Add(kKeyboard)
+            kKeyboard.CurrentInput = m_ktbInput
+            TypeText(kKeyboard, "ab")
+        End Using
         Assert.Equal("12", m_ktbInput.Text)
     End Sub
 

@@ -41,10 +41,16 @@ Public Class LabelTests
     End Sub
 
     ''' <summary>
-    ''' Without Print Barcode the strip at the left edge stays white.
+    ''' Without Print Barcode the strip at the left edge stays white; a label lower than the code's
+    ''' 57 modules still gets its strip.
     ''' </summary>
     <Fact>
     Public Sub BarcodeStripFollowsTheSetting()
+        Using lLabel As New Label With {.StockCode = "4021"}
+            Assert.True(CountDark(DirectCast(lLabel.GetLabelBitmap(), Bitmap), Settings.LabelBarcodeSize) > 0)
+        End Using
+
+        Settings.LabelHeightDots = 50
         Using lLabel As New Label With {.StockCode = "4021"}
             Assert.True(CountDark(DirectCast(lLabel.GetLabelBitmap(), Bitmap), Settings.LabelBarcodeSize) > 0)
         End Using

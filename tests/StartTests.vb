@@ -47,17 +47,30 @@ Public Class StartTests
 #Region "Sounds"
 
     ''' <summary>
-    ''' The sounds load from the program's folder; a path that the player cannot read would end the
-    ''' program on the player's own thread at the first sound.
+    ''' The sounds load from the program's folder; a sound that the player cannot read would end the
+    ''' program on the player's own thread when played, so one that is missing is not kept.
     ''' </summary>
     <Fact>
     Public Sub SoundsLoadFromTheProgramFolder()
-        Hardware.Initialize()
+        Dim strSound As String = Path.Combine(Path.GetDirectoryName(GetType(Hardware).Assembly.Location), "Success.wav")
 
-        For Each strField As String In {"m_spSuccess", "m_spFailure"}
-            DirectCast(GetType(Hardware).GetField(strField, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Media.SoundPlayer).Load()
-        Next
+        Hardware.Initialize()
+        Assert.NotNull(SoundPlayerOf("m_spSuccess"))
+        Assert.NotNull(SoundPlayerOf("m_spFailure"))
+
+        File.Move(strSound, strSound & ".hidden")
+        Try
+            Hardware.Initialize()
+            Assert.Null(SoundPlayerOf("m_spSuccess"))
+        Finally
+            File.Move(strSound & ".hidden", strSound)
+            Hardware.Initialize()
+        End Try
     End Sub
+
+    Private Function SoundPlayerOf(strField As String) As Media.SoundPlayer
+        Return DirectCast(GetType(Hardware).GetField(strField, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Media.SoundPlayer)
+    End Function
 
 #End Region
 
