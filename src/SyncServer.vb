@@ -206,7 +206,7 @@ Public Class SyncServer : Implements IDisposable
                             HandleSetProductDataTimestamp(ntwStream)
 
                         Case SyncCommand.KillApplication
-                            ntwStream.WriteByte(&HFE)
+                            ntwStream.WriteByte(SyncCommand.KillApplication)
                             tcClient.Close()
 
                             Application.Exit()
@@ -214,7 +214,7 @@ Public Class SyncServer : Implements IDisposable
                             Return
 
                         Case SyncCommand.ExitSync
-                            ntwStream.WriteByte(&HFF)
+                            ntwStream.WriteByte(SyncCommand.ExitSync)
                             Exit Do
 
                     End Select
@@ -247,25 +247,25 @@ Public Class SyncServer : Implements IDisposable
     End Sub
 
     Private Sub HandlePing(nsStream As NetworkStream)
-        nsStream.WriteByte(0)
+        nsStream.WriteByte(SyncCommand.Ping)
     End Sub
 
     Private Sub HandlePrepareUploadProducts(ByVal nsStream As NetworkStream)
         DbProduct.Truncate()
-        nsStream.WriteByte(1)
+        nsStream.WriteByte(SyncCommand.PrepareUploadProducts)
     End Sub
 
     Private Sub HandleBatchUploadProducts(nsStream As NetworkStream)
         Dim lstProducts As New List(Of DbProduct)
-        Dim blnCompression As Boolean = CBool(nsStream.ReadBoolean())
+        Dim blnCompression As Boolean = nsStream.ReadBoolean()
         Dim intRecordCount As Integer = nsStream.ReadInteger()
         Dim intPayloadSize As Integer = nsStream.ReadInteger()
 
         Using msRecords As MemoryStream = nsStream.GetMemoryStream(intPayloadSize)
             If blnCompression Then
-                Using dsDeompressedStream As New DeflateStream(msRecords, CompressionMode.Decompress)
+                Using dsDecompressedStream As New DeflateStream(msRecords, CompressionMode.Decompress)
                     For i As Integer = 0 To intRecordCount - 1
-                        lstProducts.Add(DbProduct.FromStream(dsDeompressedStream))
+                        lstProducts.Add(DbProduct.FromStream(dsDecompressedStream))
                     Next
                 End Using
             Else
@@ -277,25 +277,25 @@ Public Class SyncServer : Implements IDisposable
 
         DbProduct.ImportRecords(lstProducts)
 
-        nsStream.WriteByte(2)
+        nsStream.WriteByte(SyncCommand.BatchUploadProducts)
     End Sub
 
     Private Sub HandlePrepareUploadBarcodes(ByVal nsStream As NetworkStream)
         DbBarcode.Truncate()
-        nsStream.WriteByte(3)
+        nsStream.WriteByte(SyncCommand.PrepareUploadBarcodes)
     End Sub
 
     Private Sub HandleBatchUploadBarcodes(nsStream As NetworkStream)
         Dim lstBarcodes As New List(Of DbBarcode)
-        Dim blnCompression As Boolean = CBool(nsStream.ReadBoolean())
+        Dim blnCompression As Boolean = nsStream.ReadBoolean()
         Dim intRecordCount As Integer = nsStream.ReadInteger()
         Dim intPayloadSize As Integer = nsStream.ReadInteger()
 
         Using msRecords As MemoryStream = nsStream.GetMemoryStream(intPayloadSize)
             If blnCompression Then
-                Using dsDeompressedStream As New DeflateStream(msRecords, CompressionMode.Decompress)
+                Using dsDecompressedStream As New DeflateStream(msRecords, CompressionMode.Decompress)
                     For i As Integer = 0 To intRecordCount - 1
-                        lstBarcodes.Add(DbBarcode.FromStream(dsDeompressedStream))
+                        lstBarcodes.Add(DbBarcode.FromStream(dsDecompressedStream))
                     Next
                 End Using
             Else
@@ -307,7 +307,7 @@ Public Class SyncServer : Implements IDisposable
 
         DbBarcode.ImportRecords(lstBarcodes)
 
-        nsStream.WriteByte(4)
+        nsStream.WriteByte(SyncCommand.BatchUploadBarcodes)
     End Sub
 
     Private Sub HandleDownloadConfiguration(ByVal nsStream As NetworkStream)
@@ -332,7 +332,7 @@ Public Class SyncServer : Implements IDisposable
 
         nsStream.WriteString(dsSettings.Serialize())
 
-        nsStream.WriteByte(5)
+        nsStream.WriteByte(SyncCommand.DownloadConfiguration)
     End Sub
 
     Private Sub HandleUploadConfiguration(nsStream As NetworkStream)
@@ -358,18 +358,18 @@ Public Class SyncServer : Implements IDisposable
         Settings.LabelBarcodeMargin = dsSettings.LabelBarcodeMargin
         Settings.SaveSettings()
 
-        nsStream.WriteByte(6)
+        nsStream.WriteByte(SyncCommand.UploadConfiguration)
     End Sub
 
     Private Sub HandleGetProductDataTimestamp(ByVal nsStream As NetworkStream)
         nsStream.WriteDateTime(Settings.ProductDataTimestamp)
-        nsStream.WriteByte(7)
+        nsStream.WriteByte(SyncCommand.GetProductDataTimestamp)
     End Sub
 
     Private Sub HandleSetProductDataTimestamp(ByVal nsStream As NetworkStream)
         Settings.ProductDataTimestamp = nsStream.ReadDateTime
         Settings.SaveSettings()
-        nsStream.WriteByte(8)
+        nsStream.WriteByte(SyncCommand.SetProductDataTimestamp)
     End Sub
 
 #Region "IDisposable Support"
