@@ -76,28 +76,28 @@ Public Class clsSettings
   Public Shared Function LoadSettings() As clsSettings
     If Not Directory.Exists(SETTINGS_PATH) Then Directory.CreateDirectory(SETTINGS_PATH)
 
-    Dim settings As String = String.Empty
+    Dim strSettings As String = String.Empty
 
     Try
-      Using zStreamReader As StreamReader = File.OpenText(Path.Combine(SETTINGS_PATH, SETTINGS_FILE))
-        settings = zStreamReader.ReadToEnd()
+      Using oStreamReader As StreamReader = File.OpenText(Path.Combine(SETTINGS_PATH, SETTINGS_FILE))
+        strSettings = oStreamReader.ReadToEnd()
       End Using
 
-      Return LoadSettingsString(settings)
+      Return LoadSettingsString(strSettings)
     Catch ex As Exception
-      Using zStreamReader As StreamReader = File.OpenText(Path.Combine(SETTINGS_PATH, SETTINGS_FILE_BACKUP))
-        settings = zStreamReader.ReadToEnd()
+      Using oStreamReader As StreamReader = File.OpenText(Path.Combine(SETTINGS_PATH, SETTINGS_FILE_BACKUP))
+        strSettings = oStreamReader.ReadToEnd()
       End Using
 
-      Return LoadSettingsString(settings)
+      Return LoadSettingsString(strSettings)
     End Try
   End Function
 
   Public Shared Function LoadSettingsString(strSettings As String) As clsSettings
-    Dim oXmlSerializerNamespaces As New XmlSerializer(GetType(clsSettings))
+    Dim oXmlSerializer As New XmlSerializer(GetType(clsSettings))
 
     Using oStringReader As New StringReader(strSettings)
-      Return oXmlSerializerNamespaces.Deserialize(oStringReader)
+      Return oXmlSerializer.Deserialize(oStringReader)
     End Using
   End Function
 
