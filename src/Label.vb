@@ -169,7 +169,7 @@ Public Class Label
     Dim lpPrinter As New LabelPrinter()
     lpPrinter.Open()
     lpPrinter.BeginLabel()
-    lpPrinter.DrawBitmap(DirectCast(GetLabelBitmap(), Bitmap), 0, 0)
+    lpPrinter.DrawBitmap(GetLabelBitmap(), 0, 0)
     lpPrinter.EndLabel()
     lpPrinter.Close()
   End Sub
@@ -179,7 +179,7 @@ Public Class Label
   ''' Settings later has no effect until a label property changes. Callers must not dispose the
   ''' returned bitmap.
   ''' </summary>
-  Public Function GetLabelBitmap() As Object
+  Public Function GetLabelBitmap() As Bitmap
     If m_bLabelBitmap Is Nothing Then
       m_bLabelBitmap = CreateLabelBitmap(Settings.LabelWidthDots, Settings.LabelHeightDots)
     End If
@@ -189,20 +189,20 @@ Public Class Label
   Private Function CreateLabelBitmap(intWidth As Integer, intHeight As Integer) As Bitmap
     Dim bBitmap As New Bitmap(intWidth, intHeight, PixelFormat.Format24bppRgb)
 
-    Dim zPr As New PriceDetails(m_decPrice)
+    Dim pdPrice As New PriceDetails(m_decPrice)
 
     Dim sngWidth As Single = intWidth
     Dim sngHeight As Single = intHeight
 
     Dim dRectF As RectangleF
     Dim sngPriceLineHeight As Single
-    Dim zSize As SizeF
+    Dim szSize As SizeF
     Dim intLeft As Integer
     Dim intTop As Integer
 
     Using gGraphics As Graphics = Graphics.FromImage(bBitmap)
-      Using zPen As New Pen(Color.Black)
-        Using zBrush As New SolidBrush(Color.Black)
+      Using penBlack As New Pen(Color.Black)
+        Using sbBlack As New SolidBrush(Color.Black)
           Using fStockCodeFont As New Font(FontFamily.GenericSansSerif, Settings.LabelCodeFontSize, FontStyle.Regular)
             Using fDescriptionFont As New Font(FontFamily.GenericSansSerif, Settings.LabelDescriptionFontSize, FontStyle.Regular)
               Using fPriceFont As New Font(FontFamily.GenericSansSerif, Settings.LabelPriceFontSize, FontStyle.Bold)
@@ -217,72 +217,72 @@ Public Class Label
                   ' The price is laid out right to left: cents, then dollars, then "$", each
                   ' shrinking sngWidth by its own width. Example: 380 - 30 - 120 - 15 = 215
                   ' remains.
-                  If zPr.CentsText.Length Then
-                    zSize = gGraphics.MeasureString(zPr.CentsText, fCentsFont)
-                    gGraphics.DrawString(zPr.CentsText, fCentsFont, zBrush, sngWidth - zSize.Width, (intHeight - sngPriceLineHeight) / 2)
-                    sngWidth -= zSize.Width
+                  If pdPrice.CentsText.Length Then
+                    szSize = gGraphics.MeasureString(pdPrice.CentsText, fCentsFont)
+                    gGraphics.DrawString(pdPrice.CentsText, fCentsFont, sbBlack, sngWidth - szSize.Width, (intHeight - sngPriceLineHeight) / 2)
+                    sngWidth -= szSize.Width
                   End If
 
-                  zSize = gGraphics.MeasureString(zPr.DollarsText, fPriceFont)
-                  gGraphics.DrawString(zPr.DollarsText, fPriceFont, zBrush, sngWidth - zSize.Width, (intHeight - sngPriceLineHeight) / 2)
-                  sngWidth -= zSize.Width
+                  szSize = gGraphics.MeasureString(pdPrice.DollarsText, fPriceFont)
+                  gGraphics.DrawString(pdPrice.DollarsText, fPriceFont, sbBlack, sngWidth - szSize.Width, (intHeight - sngPriceLineHeight) / 2)
+                  sngWidth -= szSize.Width
 
-                  zSize = gGraphics.MeasureString("$", fCentsFont)
-                  gGraphics.DrawString("$", fCentsFont, zBrush, sngWidth - zSize.Width, (intHeight - sngPriceLineHeight) / 2)
-                  sngWidth -= zSize.Width
+                  szSize = gGraphics.MeasureString("$", fCentsFont)
+                  gGraphics.DrawString("$", fCentsFont, sbBlack, sngWidth - szSize.Width, (intHeight - sngPriceLineHeight) / 2)
+                  sngWidth -= szSize.Width
 
                   ' This removes the barcode strip and its margin, so with the default 20 + 5
                   ' the example leaves 190 for text.
                   sngWidth -= Settings.LabelBarcodeSize + Settings.LabelBarcodeMargin
 
-                  zSize = gGraphics.MeasureString("M", fStockCodeFont)
+                  szSize = gGraphics.MeasureString("M", fStockCodeFont)
                   ' The description is centred in the height above the bottom stock-code line.
-                  sngHeight -= zSize.Height
+                  sngHeight -= szSize.Height
 
                   intLeft = Settings.LabelBarcodeSize + Settings.LabelBarcodeMargin
-                  intTop = CInt(intHeight - zSize.Height)
+                  intTop = CInt(intHeight - szSize.Height)
 
                   ' The columns have fixed widths: six "M" for the code, one for the condition
                   ' and eight for a yyyyMMdd date. Each advance happens even when its text is
                   ' not drawn, so the flags keep their position whatever the print options are.
-                  zSize = gGraphics.MeasureString("MMMMMM", fStockCodeFont)
+                  szSize = gGraphics.MeasureString("MMMMMM", fStockCodeFont)
                   If Settings.PrintingPrintDetails Then
-                    dRectF = New RectangleF(intLeft, intTop, sngWidth, zSize.Height)
-                    gGraphics.DrawString(m_strStockCode, fStockCodeFont, zBrush, dRectF)
+                    dRectF = New RectangleF(intLeft, intTop, sngWidth, szSize.Height)
+                    gGraphics.DrawString(m_strStockCode, fStockCodeFont, sbBlack, dRectF)
                   End If
-                  intLeft += zSize.Width + m_intStockLineSeparatorWidth
+                  intLeft += szSize.Width + m_intStockLineSeparatorWidth
 
-                  zSize = gGraphics.MeasureString("M", fStockCodeFont)
+                  szSize = gGraphics.MeasureString("M", fStockCodeFont)
                   If Settings.PrintingPrintDetails Then
-                    dRectF = New RectangleF(intLeft, intTop, sngWidth, zSize.Height)
-                    gGraphics.DrawString(m_strConditionCode, fStockCodeFont, zBrush, dRectF)
+                    dRectF = New RectangleF(intLeft, intTop, sngWidth, szSize.Height)
+                    gGraphics.DrawString(m_strConditionCode, fStockCodeFont, sbBlack, dRectF)
                   End If
-                  intLeft += zSize.Width + m_intStockLineSeparatorWidth
+                  intLeft += szSize.Width + m_intStockLineSeparatorWidth
 
-                  zSize = gGraphics.MeasureString("MMMMMMMM", fStockCodeFont)
+                  szSize = gGraphics.MeasureString("MMMMMMMM", fStockCodeFont)
                   If Settings.PrintingPrintDate Then
-                    dRectF = New RectangleF(intLeft, intTop, sngWidth, zSize.Height)
-                    gGraphics.DrawString(m_dtPrintDate.ToString("yyyyMMdd"), fStockCodeFont, zBrush, dRectF)
+                    dRectF = New RectangleF(intLeft, intTop, sngWidth, szSize.Height)
+                    gGraphics.DrawString(m_dtPrintDate.ToString("yyyyMMdd"), fStockCodeFont, sbBlack, dRectF)
                   End If
-                  intLeft += zSize.Width + m_intStockLineSeparatorWidth
+                  intLeft += szSize.Width + m_intStockLineSeparatorWidth
 
                   ' This uses the date column height, which is correct because it is the same
                   ' font.
                   If Settings.PrintingPrintDetails Then
-                    dRectF = New RectangleF(intLeft, intTop, sngWidth, zSize.Height)
-                    gGraphics.DrawString(m_strInfoFlags, fStockCodeFont, zBrush, dRectF)
+                    dRectF = New RectangleF(intLeft, intTop, sngWidth, szSize.Height)
+                    gGraphics.DrawString(m_strInfoFlags, fStockCodeFont, sbBlack, dRectF)
                   End If
 
                   ' LabelDescriptionWidth caps the wrap width even when more room is left beside
                   ' the price.
                   If sngWidth > Settings.LabelDescriptionWidth Then sngWidth = Settings.LabelDescriptionWidth
-                  zSize = MeasureStringWrapped.Measure(gGraphics, m_strDescription, fDescriptionFont, sngWidth)
-                  Using zFormat As New StringFormat()
-                    zFormat.Alignment = StringAlignment.Center
+                  szSize = MeasureStringWrapped.Measure(gGraphics, m_strDescription, fDescriptionFont, sngWidth)
+                  Using sfFormat As New StringFormat()
+                    sfFormat.Alignment = StringAlignment.Center
                     ' Measure returns the width of the wrapped text, so centring happens inside
                     ' that box, which starts at the edge of the barcode strip.
-                    dRectF = New RectangleF(Settings.LabelBarcodeSize + Settings.LabelBarcodeMargin, (sngHeight - zSize.Height) / 2, zSize.Width, zSize.Height)
-                    gGraphics.DrawString(m_strDescription, fDescriptionFont, zBrush, dRectF, zFormat)
+                    dRectF = New RectangleF(Settings.LabelBarcodeSize + Settings.LabelBarcodeMargin, (sngHeight - szSize.Height) / 2, szSize.Width, szSize.Height)
+                    gGraphics.DrawString(m_strDescription, fDescriptionFont, sbBlack, dRectF, sfFormat)
                   End Using
 
                   If Settings.PrintingPrintBarcode Then

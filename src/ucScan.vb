@@ -210,7 +210,7 @@ Public Class ucScan
                 Me.lblCurrentPriceLabel.Visible = False
             End If
             ' The promotion end date is shown as day/month/year.
-            If pProduct.PromoEndDate Is Nothing = False Then
+            If pProduct.PromoEndDate IsNot Nothing Then
                 Me.lblPromoEnd.Text = pProduct.PromoEndDate.Value.ToString("dd/MM/yyyy")
                 Me.lblPromoEnd.Visible = True
                 Me.lblPromoEndLabel.Visible = True
@@ -274,7 +274,7 @@ Public Class ucScan
     ''' </summary>
     Private Function CreateLabelBitmap() As Bitmap
         With Me.m_lLabel
-            Dim bmLabel As Bitmap = CType(.GetLabelBitmap, Bitmap)
+            Dim bmLabel As Bitmap = .GetLabelBitmap
 
             ' Scale the label to the display width
             Dim targetScalingFactor As Single = CType(Me.bdLabel.MaxBitmapWidth, Single) / CType(bmLabel.Width, Single)

@@ -47,17 +47,17 @@ Public Class LabelTests
     <Fact>
     Public Sub BarcodeStripFollowsTheSetting()
         Using lLabel As New Label With {.StockCode = "4021"}
-            Assert.True(CountDark(DirectCast(lLabel.GetLabelBitmap(), Bitmap), Settings.LabelBarcodeSize) > 0)
+            Assert.True(CountDark(lLabel.GetLabelBitmap(), Settings.LabelBarcodeSize) > 0)
         End Using
 
         Settings.LabelHeightDots = 50
         Using lLabel As New Label With {.StockCode = "4021"}
-            Assert.True(CountDark(DirectCast(lLabel.GetLabelBitmap(), Bitmap), Settings.LabelBarcodeSize) > 0)
+            Assert.True(CountDark(lLabel.GetLabelBitmap(), Settings.LabelBarcodeSize) > 0)
         End Using
 
         Settings.PrintingPrintBarcode = False
         Using lLabel As New Label With {.StockCode = "4021"}
-            Assert.Equal(0, CountDark(DirectCast(lLabel.GetLabelBitmap(), Bitmap), Settings.LabelBarcodeSize))
+            Assert.Equal(0, CountDark(lLabel.GetLabelBitmap(), Settings.LabelBarcodeSize))
         End Using
     End Sub
 
