@@ -72,7 +72,7 @@ Public Class LabelPrinter
 
             ' Matches the UTF-8 encoding that Write uses for every line.
             Me.Write("ENCODING UTF-8")
-            Me.Write("! U1 setvar ""media.sense_mode"" ""bar""")
+            Me.Write("! U1 setvar ""media.sense_mode"" """ & SENSE_MODE & """")
             Me.Write("! U1 setvar ""media.type"" ""label""")
             Me.Write("! U1 setvar ""power.inactivity_timeout"" ""0""")
         End If
@@ -94,14 +94,14 @@ Public Class LabelPrinter
         Me.Command("IN-DOTS")
 
         ' The last value asks for one copy of the label.
-        Me.Command("!", CStr(0), CStr(Settings.LabelPrinterDpiX), CStr(Settings.LabelPrinterDpiY), CStr(Settings.LabelHeightDots), CStr(1))
+        Me.Command("!", "0", CStr(Settings.LabelPrinterDpiX), CStr(Settings.LabelPrinterDpiY), CStr(Settings.LabelHeightDots), "1")
         Me.Command("TONE", CStr(Settings.LabelPrinterTone))
         Me.Command("SPEED", CStr(Settings.LabelPrinterSpeed))
         Me.Command("PAGE-WIDTH", CStr(Settings.LabelWidthDots))
     End Sub
 
     Public Sub EndLabel()
-        Me.Command("PRESENT-AT", CStr(Settings.LabelTearOffDistance), CStr(0))
+        Me.Command("PRESENT-AT", CStr(Settings.LabelTearOffDistance), "0")
         Me.Command("FORM")
         Me.Command("PRINT")
     End Sub
@@ -143,7 +143,7 @@ Public Class LabelPrinter
     End Sub
 
     Public Sub DrawBarcodeWithText(ByVal strBarcode As String, ByVal strType As String, ByVal rRect As Rectangle, ByVal intRatio As Integer)
-        Me.Command("BARCODE-TEXT", CStr(7), CStr(0), CStr(5))
+        Me.Command("BARCODE-TEXT", "7", "0", "5")
         Me.Command("BARCODE", strType, CStr(rRect.Width), CStr(intRatio), CStr(rRect.Height), CStr(rRect.Left), CStr(rRect.Top), strBarcode)
     End Sub
 
