@@ -92,7 +92,6 @@ Public Class BarcodeCODE128
         Dim intLoop1 As Integer
         Dim intLoop2 As Integer
         Dim intLoop3 As Integer
-        Dim bytColor As Byte
 
         'Get the max number of lines the barcode can be stretched to
         Dim intHeightMultiplier As Integer = Int(intAvailableHeight / abytRawBarcodeData.Length)
@@ -150,13 +149,12 @@ Public Class BarcodeCODE128
     ''' is 3 * 11 + 13 = 46.
     ''' </summary>
     Public Shared Function MeasureBarcodeBitmap(ByVal strData As String) As Integer
-        Dim abytRawBarcodeData() As Byte = CompileBarcode(strData)
-        Return abytRawBarcodeData.Length
+        Return CompileBarcode(strData).Length
     End Function
 
 
     Public Shared Function CompileBarcode(ByVal strData As String) As Byte()
-        Dim abytBarcodeLine As New List(Of Byte)
+        Dim lstBarcodeLine As New List(Of Byte)
         Dim intLoop1 As Integer
         Dim intLoop2 As Integer
         Dim abytBarcodeWidths() As Byte
@@ -169,71 +167,69 @@ Public Class BarcodeCODE128
         ' Each width becomes that many pixels of the same colour.
         For intLoop1 = 0 To abytBarcodeWidths.Length - 1
             For intLoop2 = 0 To abytBarcodeWidths(intLoop1) - 1
-                abytBarcodeLine.Add(bytNextColor)
+                lstBarcodeLine.Add(bytNextColor)
             Next
             bytNextColor = Not bytNextColor
         Next
 
-        Return abytBarcodeLine.ToArray
+        Return lstBarcodeLine.ToArray
     End Function
     Private Shared Function CompileCode128BarcodeWidths(ByVal strData As String) As Byte()
-        Dim lstBarcodeData As List(Of Integer) = GetCode128Symbols(strData)
-        Dim abytBarcodeWidths As Byte() = GetCode128Widths(lstBarcodeData)
-        Return abytBarcodeWidths
+        Return GetCode128Widths(GetCode128Symbols(strData))
     End Function
 
     Private Shared Function GetCode128Symbols(ByVal strData As String) As List(Of Integer)
-        Dim chrData As New List(Of Char)
+        Dim lstChars As New List(Of Char)
         Dim intSet As Integer
         Dim intLoop1 As Integer
         Dim lstSymbols As New List(Of Integer)
         For intLoop1 = 0 To strData.Length - 1
-            chrData.Add(strData(intLoop1))
+            lstChars.Add(strData(intLoop1))
         Next
         ' The barcode starts directly in Code C only when the first two characters are digits.
         ' Otherwise it starts in Code B. An empty string still produces start B, checksum 1 and
         ' stop.
-        If chrData.Count > 1 AndAlso IsNumber(chrData(0)) AndAlso IsNumber(chrData(1)) Then
+        If lstChars.Count > 1 AndAlso IsNumber(lstChars(0)) AndAlso IsNumber(lstChars(1)) Then
             lstSymbols.Add(m_intStart(2))
             intSet = 2
         Else
             lstSymbols.Add(m_intStart(1))
             intSet = 1
         End If
-        For intLoop1 = 0 To chrData.Count - 1
+        For intLoop1 = 0 To lstChars.Count - 1
             If intSet = 1 Then 'Character
                 ' The code switches to Code C only when at least three digits remain from this
                 ' position.
-                If chrData.Count > intLoop1 + 2 AndAlso IsNumber(chrData(intLoop1)) AndAlso IsNumber(chrData(intLoop1 + 1)) AndAlso IsNumber(chrData(intLoop1 + 2)) Then
+                If lstChars.Count > intLoop1 + 2 AndAlso IsNumber(lstChars(intLoop1)) AndAlso IsNumber(lstChars(intLoop1 + 1)) AndAlso IsNumber(lstChars(intLoop1 + 2)) Then
                     lstSymbols.Add(m_intCodeSwitch(1, 2))
                     intSet = 2
-                    lstSymbols.Add(EncodeCodeC(chrData(intLoop1), chrData(intLoop1 + 1)))
+                    lstSymbols.Add(EncodeCodeC(lstChars(intLoop1), lstChars(intLoop1 + 1)))
                     ' This skips the second digit of the pair, and the For loop then adds its own
                     ' step.
                     intLoop1 += 1
                 Else
-                    lstSymbols.Add(EncodeCodeB(chrData(intLoop1)))
+                    lstSymbols.Add(EncodeCodeB(lstChars(intLoop1)))
                 End If
             ElseIf intSet = 2 Then 'Number
                 ' A single digit left at the end cannot form a Code C pair, so it is sent in Code
                 ' B.
-                If chrData.Count <= intLoop1 + 1 Then
+                If lstChars.Count <= intLoop1 + 1 Then
                     lstSymbols.Add(m_intCodeSwitch(2, 1))
                     intSet = 1
-                    lstSymbols.Add(EncodeCodeB(chrData(intLoop1)))
-                ElseIf Not IsNumber(chrData(intLoop1)) OrElse Not IsNumber(chrData(intLoop1 + 1)) Then
+                    lstSymbols.Add(EncodeCodeB(lstChars(intLoop1)))
+                ElseIf Not IsNumber(lstChars(intLoop1)) OrElse Not IsNumber(lstChars(intLoop1 + 1)) Then
                     lstSymbols.Add(m_intCodeSwitch(2, 1))
                     intSet = 1
-                    lstSymbols.Add(EncodeCodeB(chrData(intLoop1)))
+                    lstSymbols.Add(EncodeCodeB(lstChars(intLoop1)))
                 Else
-                    lstSymbols.Add(EncodeCodeC(chrData(intLoop1), chrData(intLoop1 + 1)))
+                    lstSymbols.Add(EncodeCodeC(lstChars(intLoop1), lstChars(intLoop1 + 1)))
                     intLoop1 += 1
                 End If
             End If
         Next
         ' The checksum must be computed before the stop symbol is appended, since it covers only
         ' the start and data symbols. For "12": 105 + 12 * 1 = 117, and 117 Mod 103 = 14.
-        lstSymbols.Add(CInt(CalculateCode128Checksum(lstSymbols)))
+        lstSymbols.Add(CalculateCode128Checksum(lstSymbols))
         lstSymbols.Add(m_intStop)
         Return lstSymbols
     End Function
@@ -268,11 +264,11 @@ Public Class BarcodeCODE128
 
     Private Shared Function GetCode128Widths(ByVal lstValues As List(Of Integer)) As Byte()
         Dim intValue As Integer
-        Dim abytBarcodeWidths As New List(Of Byte)
+        Dim lstBarcodeWidths As New List(Of Byte)
         For Each intValue In lstValues
-            abytBarcodeWidths.AddRange(m_cdChars(intValue).WidthData)
+            lstBarcodeWidths.AddRange(m_cdChars(intValue).WidthData)
         Next
-        Return abytBarcodeWidths.ToArray
+        Return lstBarcodeWidths.ToArray
     End Function
 
     Private Shared Function BuildBarcodeData() As Code128Data()
