@@ -208,12 +208,12 @@ Public Class DbBarcode
   ''' </summary>
   Public Shared Function FromStream(sStream As Stream) As DbBarcode
 
-    Dim dbFile As New DbBarcode
+    Dim recBarcode As New DbBarcode
 
-    dbFile.m_strBarcode = modStreamExtensions.ReadString(sStream)
-    dbFile.m_strProductCode = modStreamExtensions.ReadString(sStream)
+    recBarcode.m_strBarcode = modStreamExtensions.ReadString(sStream)
+    recBarcode.m_strProductCode = modStreamExtensions.ReadString(sStream)
 
-    Return dbFile
+    Return recBarcode
 
   End Function
 

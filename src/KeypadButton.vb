@@ -122,7 +122,7 @@ Public Class KeypadButton
 
   End Sub
 
-  Private Sub clsKeypadButton_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
+  Private Sub KeypadButton_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
 
     ' m_dtLastMessageTime starts at the default DateTime, so the first press always passes.
     Dim tsElapsed As TimeSpan = DateTime.UtcNow - m_dtLastMessageTime

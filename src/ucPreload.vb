@@ -24,9 +24,9 @@ Public Class ucPreload
             Call DbBarcode.LoadRecords()
             Call DbProduct.LoadRecords()
 
-        Catch et As Exception
+        Catch ex As Exception
 
-            MsgBox(et.GetType().Name & ": " & et.Message, MsgBoxStyle.Critical, "Error")
+            MsgBox(ex.GetType().Name & ": " & ex.Message, MsgBoxStyle.Critical, "Error")
             Application.Exit()
             Exit Sub
 

@@ -19,20 +19,20 @@ Public Class ucSearch
     End Sub
 
     Private Sub ProcessEntry(ByVal strValue As String)
-        Dim d As RecordBindingList(Of DbProduct)
+        Dim rblResults As RecordBindingList(Of DbProduct)
 
         ' Results are capped at fifty products.
-        d = DbProduct.Search(strValue, 50)
+        rblResults = DbProduct.Search(strValue, 50)
 
         ' An empty result leaves nothing selectable, so Accept is switched off here rather than
         ' left enabled from an earlier search.
-        If d.Count = 0 Then
+        If rblResults.Count = 0 Then
             ' No results; disable selection.
             butAccept.Enabled = False
         End If
 
         ' Set the search results as the datasource for the list box.
-        lbProducts.DataSource = d
+        lbProducts.DataSource = rblResults
 
     End Sub
 
